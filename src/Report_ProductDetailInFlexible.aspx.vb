@@ -317,8 +317,13 @@ Public Class Reports_Report_ProductDetailInFlexible
         ' ignore key case, so "fromdate" and "fromDate" read the same value. In this branch toDate
         ' is used as given, with no day added.
         If Not IsNothing(Request.QueryString("fromDate")) And Not IsNothing(Request.QueryString("todate")) Then
-            fromDate = CDate(Request.QueryString("fromdate"))
-            toDate = CDate(Request.QueryString("toDate"))
+            Try
+                fromDate = CDate(Request.QueryString("fromdate"))
+                toDate = CDate(Request.QueryString("toDate"))
+            Catch ex As Exception
+                errorMsg.InnerHtml = "Invalid Select Date"
+                Exit Sub
+            End Try
             ReportHeader &= "(" & fromDate.ToString("dd MMMM yyyy", displayInvc) & "-" & toDate.ToString("dd MMMM yyyy", displayInvc) & ")"
         ElseIf optDaily.Checked = True Then
             Try
