@@ -143,7 +143,6 @@ Public Class Reports_Report_ProductDetailInFlexible
         If Session("LangID") Is Nothing Then
             Session("LangID") = 1
         End If
-        Dim strLangName As String = "lang" & Session("LangID").ToString
         dtLangData = GetLanguageDataTable(strPath, filename, nodePosition, 1)
 
         nodePosition = 6
@@ -387,7 +386,6 @@ Public Class Reports_Report_ProductDetailInFlexible
 
         Dim objRpt As New POSBackOfficeReport.BackOfficeReport
         Dim strAppPath As String = Util.GetLangPath(Request.PhysicalApplicationPath)
-        Dim ProductLevelName As String = ""
         ' The by-shop flag passed here is always False because it is reset in Page_Load.
         ResultData.InnerHtml = objRpt.ProductDetailInFlexibleSetReport(objCnn, GrayBGColor, AdminBGColor, Session("LangID"), fromDate, toDate, selShopID, chkDisplayByShop.Checked, chkDisplayBySaleMode.Checked, strAppPath, Session("StaffRole"))
         Dim strLang As String = "lang" & Session("LangID").ToString
